@@ -100,9 +100,9 @@ Public Class WebForm1Tests
         Dim rows = grid.Element("table").Elements("tr").ToList()
         Assert.Equal({"id", "code", "nom", "HasHours"}, rows(0).Elements("th").Select(Function(c) c.Value))
         Assert.Equal(21, rows.Count)
+        Dim hours = Function(n As Integer) If(n = 1 OrElse n = 9, "1", "0")
         Dim childId = 0
         For parent = 1 To 10
-            Dim hours = Function(n As Integer) If(n = 1 OrElse n = 9, "1", "0")
             Assert.Equal({CStr(parent), CStr(100 + parent), "Parent " & parent, hours(parent)}, rows(2 * parent - 1).Elements("td").Select(Function(c) c.Value))
             Dim children = rows(2 * parent).Element("td").Element("table").Elements("tr").ToList()
             Assert.Equal({"id", "ref_WBS_Niv1_ID", "code", "nom", "HasHours"}, children(0).Elements("th").Select(Function(c) c.Value))
