@@ -96,7 +96,7 @@ Public Class WebForm1Tests
     Private Shared Sub AssertGrid(ByVal page As String)
         Dim start = page.IndexOf("<div id=""whdg"">")
         Assert.True(start >= 0, page)
-        Dim grid = XElement.Parse(page.Substring(start, page.IndexOf("</div>", start) + 6 - start))
+        Dim grid = XElement.Parse(page.Substring(start, page.IndexOf("</div>", start) + "</div>".Length - start))
         Dim rows = grid.Element("table").Elements("tr").ToList()
         Assert.Equal({"id", "code", "nom", "HasHours"}, rows(0).Elements("th").Select(Function(c) c.Value))
         Assert.Equal(21, rows.Count)
